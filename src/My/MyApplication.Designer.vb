@@ -11,7 +11,7 @@ Namespace My
         End Sub
 
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.Form6
+            Me.MainForm = Global.Form1
         End Sub
     End Class
 End Namespace

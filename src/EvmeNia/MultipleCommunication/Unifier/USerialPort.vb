@@ -105,6 +105,28 @@ Friend Class USerialPort
         ' A write blocked longer than 500 ms throws TimeoutException.
         _SerialPort.WriteTimeout = 500
             _SerialPort.Open()
+        ' Mono's SerialPort never raises DataReceived, so there a background thread raises it
+        ' while the port is open and bytes wait to be read.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then
+            Dim Poll As New Threading.Thread(AddressOf PollReceived)
+            Poll.IsBackground = True
+            Poll.Start()
+        End If
+        End Sub
+        Private Sub PollReceived()
+        Try
+            While _SerialPort.IsOpen
+                If _SerialPort.BytesToRead > 0 Then
+                    RaiseEvent DataReceived(Me)
+                Else
+                    Threading.Thread.Sleep(1)
+                End If
+            End While
+        Catch ex As InvalidOperationException
+            ' The port was closed between the check and the read.
+        Catch ex As IO.IOException
+            ' The device went away; the port stays open until Close.
+        End Try
         End Sub
         Public Sub Close()
         _SerialPort.Close()

@@ -1,0 +1,132 @@
+' Stand-in for the serial card reader, a device that cannot be had here (stubs/). It answers the
+' program's command frames on a pseudo-terminal as ../shared/reader-protocol.md sets out, computing
+' every reply from its own state: mode, clock, log records and the card in its field.
+Public Class ReaderStandIn
+    Implements IDisposable
+
+    Public Const DefaultICodeUid As String = "0A1B2C3D4E5F07E0"
+    Public Const DefaultMifareSerial As String = "1A2B3C4D"
+
+    Private ReadOnly Terminal As PseudoTerminal
+    Private ReadOnly Worker As Threading.Thread
+    Private Running As Boolean = True
+
+    ' "icode", "mifare" or "none"; CardId is the ICode UID in the reader's order or the Mifare serial.
+    Private ReadOnly CardKind As String
+    Private ReadOnly CardId As String
+    Private Mode As String = "0"
+    ' The clock starts at 2000-01-01 00:00:00, as a reader's does before anyone sets it.
+    Private ClockOffset As TimeSpan = New DateTime(2000, 1, 1) - DateTime.Now
+    Private ReadOnly Logs As New List(Of String)
+
+    ''' <summary>
+    ''' Card: "icode[:UID]", "mifare[:serial]" or "none". The port link is made at once.
+    ''' </summary>
+    Public Sub New(portPath As String, card As String)
+        Dim Parts() As String = card.Split(":"c)
+        CardKind = Parts(0).ToLowerInvariant()
+        Select Case CardKind
+            Case "icode"
+                CardId = If(Parts.Length > 1, Parts(1), DefaultICodeUid)
+            Case "mifare"
+                CardId = If(Parts.Length > 1, Parts(1), DefaultMifareSerial)
+            Case "none"
+            Case Else
+                Throw New ArgumentException("Unknown card: " & card)
+        End Select
+        Terminal = New PseudoTerminal(portPath)
+        Worker = New Threading.Thread(AddressOf Serve)
+        Worker.IsBackground = True
+        Worker.Start()
+    End Sub
+
+    Private Sub Serve()
+        Dim Buffer(1023) As Byte
+        Dim Frame As New List(Of Byte)
+        While Running
+            Dim Count As Integer = Terminal.Read(Buffer, 50)
+            For i As Integer = 0 To Count - 1
+                If Buffer(i) = &H1 Then
+                    Frame.Clear()
+                ElseIf Buffer(i) = &HD Then
+                    Dim Command As String = Text.Encoding.ASCII.GetString(Frame.ToArray())
+                    Frame.Clear()
+                    ' Payload, then two hex digits of 01 XOR every payload byte.
+                    Dim Payload As String = Command.Substring(0, Math.Max(0, Command.Length - 2))
+                    If Payload <> "" AndAlso Command.Substring(Payload.Length) = Checksum(&H1, Payload) Then
+                        For Each Reply As String In Answer(Payload)
+                            Send(Reply)
+                        Next
+                    End If
+                Else
+                    Frame.Add(Buffer(i))
+                End If
+            Next
+        End While
+    End Sub
+
+    Private Shared Function Checksum(seed As Integer, payload As String) As String
+        For Each c As Char In payload
+            seed = seed Xor AscW(c)
+        Next
+        Return seed.ToString("X2")
+    End Function
+
+    Private Sub Send(payload As String)
+        Terminal.Write(Text.Encoding.ASCII.GetBytes(ChrW(2) & payload & Checksum(&H2, payload) & vbCr))
+    End Sub
+
+    Private Function Clock() As String
+        Return (DateTime.Now + ClockOffset).ToString("yyyyMMddHHmmss")
+    End Function
+
+    ''' <summary>
+    ''' The reply payloads to one command payload, in the order they are sent.
+    ''' </summary>
+    Private Function Answer(payload As String) As List(Of String)
+        Dim Replies As New List(Of String)
+        Dim Letter As String = payload.Substring(0, 1)
+        Dim Args As String = payload.Substring(1)
+        Select Case Letter
+            Case "A"
+                If Args.Length = 1 AndAlso "01234".Contains(Args) Then Mode = Args
+                Replies.Add("A" & Mode)
+                ' The card arrives once each time mode 1 or 2 is set.
+                If Args.Length = 1 AndAlso (Mode = "1" OrElse Mode = "2") AndAlso CardId IsNot Nothing Then
+                    Replies.Add(CardId)
+                    Logs.Add(Clock() & CardId)
+                End If
+            Case "C"
+                If CardId Is Nothing Then
+                    Replies.Add("C00")
+                Else
+                    Replies.Add(If(CardKind = "icode", "C01", "C") & CardId)
+                    Logs.Add(Clock() & CardId)
+                End If
+            Case "W"
+                If Args.Length = 14 Then
+                    ClockOffset = DateTime.ParseExact(Args, "yyyyMMddHHmmss", Nothing) - DateTime.Now
+                End If
+                Replies.Add("W" & Clock())
+            Case "X"
+                If Args = "" Then
+                    Replies.Add("X" & Logs.Count.ToString("D6"))
+                Else
+                    Dim No As Integer = CInt(Val(Args))
+                    Dim Record As String = ""
+                    If No >= 1 AndAlso No <= Logs.Count Then Record = Logs(No - 1)
+                    Replies.Add("X" & No.ToString("D6") & Logs.Count.ToString("D6") & Record)
+                End If
+            Case "Y"
+                If Args = "5A" Then Logs.Clear()
+                Replies.Add(If(Args = "5A", "Y00", "Y01"))
+        End Select
+        Return Replies
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Running = False
+        Worker.Join()
+        Terminal.Dispose()
+    End Sub
+End Class
