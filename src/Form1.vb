@@ -54,6 +54,7 @@ Public Class Form1
                 Dim items() As String
                 '名稱；LogNo，筆數；LogNum，時間；Datetime，結果；ID(Barcode，TagId，C-Box，RFID card)
                 items = MsgData.Split(";"c)
+                If items.Length < 4 Then Exit Select ' "NoData…" (no such record) is only listed
                 txt_LogNo.Text = items(0)
                 txt_LogNum.Text = items(1)
                 txt_LogDateTime.Text = items(2)
