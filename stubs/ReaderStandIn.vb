@@ -6,6 +6,8 @@ Public Class ReaderStandIn
 
     Public Const DefaultICodeUid As String = "0A1B2C3D4E5F07E0"
     Public Const DefaultMifareSerial As String = "1A2B3C4D"
+    Public Const SerialNumber As String = "RS000123"
+    Public Const FirmwareVersion As String = "V2.10-STANDIN-01"
 
     Private ReadOnly Terminal As PseudoTerminal
     Private ReadOnly Worker As Threading.Thread
@@ -15,6 +17,10 @@ Public Class ReaderStandIn
     Private ReadOnly CardKind As String
     Private ReadOnly CardId As String
     Private Mode As String = "0"
+    Private Action As String = "0"
+    Private NetworkId As String = "01"
+    ' Parameter 01 is the auto-off time in seconds, four hex digits.
+    Private ReadOnly Parameters As New Dictionary(Of String, String) From {{"01", "012C"}, {"02", "0000"}, {"03", "0000"}}
     ' The clock starts at 2000-01-01 00:00:00, as a reader's does before anyone sets it.
     Private ClockOffset As TimeSpan = New DateTime(2000, 1, 1) - DateTime.Now
     Private ReadOnly Logs As New List(Of String)
@@ -96,6 +102,9 @@ Public Class ReaderStandIn
                     Replies.Add(CardId)
                     Logs.Add(Clock() & CardId)
                 End If
+            Case "B"
+                If Args <> "" Then Action = Args
+                Replies.Add("B" & Action)
             Case "C"
                 If CardId Is Nothing Then
                     Replies.Add("C00")
@@ -103,6 +112,19 @@ Public Class ReaderStandIn
                     Replies.Add(If(CardKind = "icode", "C01", "C") & CardId)
                     Logs.Add(Clock() & CardId)
                 End If
+            Case "R"
+                Dim Number As String = Left(Args, 2)
+                If Parameters.ContainsKey(Number) Then
+                    If Args.Length > 2 Then Parameters(Number) = Args.Substring(2)
+                    Replies.Add("R" & Number & Parameters(Number))
+                End If
+            Case "S"
+                Replies.Add("S" & SerialNumber)
+            Case "T"
+                If Args <> "" Then NetworkId = Args
+                Replies.Add("T" & NetworkId)
+            Case "V"
+                Replies.Add("V" & FirmwareVersion)
             Case "W"
                 If Args.Length = 14 Then
                     ClockOffset = DateTime.ParseExact(Args, "yyyyMMddHHmmss", Nothing) - DateTime.Now

@@ -641,6 +641,8 @@ Public Class EVRIRO
                 End If
             Case "W"
                 SendEvent(ReadDataMsgEnum.DataTime, SendDataTmp)
+            Case "T"
+                SendEvent(ReadDataMsgEnum.NetworkID, SendDataTmp)
             Case "X"
                 Dim ID As String
                 Dim _Time As String
