@@ -24,6 +24,12 @@ Public Class ReaderStandIn
     ' The clock starts at 2000-01-01 00:00:00, as a reader's does before anyone sets it.
     Private ClockOffset As TimeSpan = New DateTime(2000, 1, 1) - DateTime.Now
     Private ReadOnly Logs As New List(Of String)
+    ' The ICode tag: 28 blocks of 4 bytes (8 hex digits each), its AFI and DSFID and their locks.
+    Private ReadOnly TagBlocks As String() = Enumerable.Repeat("00000000", 28).ToArray()
+    Private Afi As String = "00"
+    Private Dsfid As String = "00"
+    Private AfiLocked As Boolean
+    Private DsfidLocked As Boolean
 
     ''' <summary>
     ''' Card: "icode[:UID]", "mifare[:serial]" or "none". The port link is made at once.
@@ -112,6 +118,9 @@ Public Class ReaderStandIn
                     Replies.Add(If(CardKind = "icode", "C01", "C") & CardId)
                     Logs.Add(Clock() & CardId)
                 End If
+            Case "D" To "O"
+                Dim Reply As String = AnswerICode(Letter, Args)
+                If Reply IsNot Nothing Then Replies.Add(Reply)
             Case "R"
                 Dim Number As String = Left(Args, 2)
                 If Parameters.ContainsKey(Number) Then
@@ -144,6 +153,48 @@ Public Class ReaderStandIn
                 Replies.Add(If(Args = "5A", "Y00", "Y01"))
         End Select
         Return Replies
+    End Function
+
+    Private Shared Function IsHex(text As String) As Boolean
+        Return text <> "" AndAlso text.All(AddressOf Uri.IsHexDigit)
+    End Function
+
+    ''' <summary>
+    ''' The ICode reader's tag commands G to L; every one but G names the tag by its UID in the
+    ''' reader's order, and another UID, or no tag, gets the failure reply.
+    ''' </summary>
+    Private Function AnswerICode(letter As String, args As String) As String
+        If Not "GHIJKL".Contains(letter) Then Return Nothing
+        If CardKind <> "icode" OrElse (letter <> "G" AndAlso Not args.StartsWith(CardId)) Then Return letter & "10"
+        Dim Rest As String = If(letter = "G", "", args.Substring(CardId.Length))
+        Select Case letter
+            Case "G"
+                Return "G00" & Afi & Dsfid & CardId
+            Case "H", "I"
+                ' First block and number of blocks less one, two hex digits each.
+                If Rest.Length < 4 OrElse Not IsHex(Rest.Substring(0, 4)) Then Return letter & "10"
+                Dim First As Integer = Convert.ToInt32(Rest.Substring(0, 2), 16)
+                Dim Count As Integer = Convert.ToInt32(Rest.Substring(2, 2), 16) + 1
+                If First + Count > TagBlocks.Length Then Return letter & "10"
+                If letter = "H" Then Return "H0000" & String.Concat(TagBlocks.Skip(First).Take(Count))
+                Dim Data As String = Rest.Substring(4)
+                If Data.Length <> Count * 8 OrElse Not IsHex(Data) Then Return "I10"
+                For i As Integer = 0 To Count - 1
+                    TagBlocks(First + i) = Data.Substring(i * 8, 8).ToUpperInvariant()
+                Next
+                Return "I00"
+            Case "J"
+                Return "J00" & Afi & Dsfid & CardId & "03" & "1B"
+            Case "K"
+                ' With a value it writes the AFI, without one it locks it; once locked, both fail.
+                If AfiLocked OrElse (Rest <> "" AndAlso (Rest.Length <> 2 OrElse Not IsHex(Rest))) Then Return "K10"
+                If Rest = "" Then AfiLocked = True Else Afi = Rest
+                Return "K00"
+            Case Else
+                If DsfidLocked OrElse (Rest <> "" AndAlso (Rest.Length <> 2 OrElse Not IsHex(Rest))) Then Return "L10"
+                If Rest = "" Then DsfidLocked = True Else Dsfid = Rest
+                Return "L00"
+        End Select
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
