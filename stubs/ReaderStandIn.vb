@@ -30,6 +30,12 @@ Public Class ReaderStandIn
     Private Dsfid As String = "00"
     Private AfiLocked As Boolean
     Private DsfidLocked As Boolean
+    ' The Mifare card: 16 sectors of 4 blocks of 16 bytes (32 hex digits each); key A and key B of
+    ' every sector are CardKey. The reader's key store holds a key per key type and sector.
+    Private Const CardKey As String = "FFFFFFFFFFFF"
+    Private ReadOnly CardBlocks As String() = Enumerable.Repeat(New String("0"c, 32), 64).ToArray()
+    Private ReadOnly StoredKeys As String() = Enumerable.Repeat(CardKey, 32).ToArray()
+    Private LoginKey As String = CardKey
 
     ''' <summary>
     ''' Card: "icode[:UID]", "mifare[:serial]" or "none". The port link is made at once.
@@ -119,7 +125,7 @@ Public Class ReaderStandIn
                     Logs.Add(Clock() & CardId)
                 End If
             Case "D" To "O"
-                Dim Reply As String = AnswerICode(Letter, Args)
+                Dim Reply As String = If(CardKind = "mifare", AnswerMifare(Letter, Args), AnswerICode(Letter, Args))
                 If Reply IsNot Nothing Then Replies.Add(Reply)
             Case "R"
                 Dim Number As String = Left(Args, 2)
@@ -195,6 +201,67 @@ Public Class ReaderStandIn
                 If Rest = "" Then DsfidLocked = True Else Dsfid = Rest
                 Return "L00"
         End Select
+    End Function
+
+    Private Shared Function KeyType(text As String) As Integer
+        Return Array.IndexOf({"60", "61"}, text)
+    End Function
+
+    ''' <summary>
+    ''' The Mifare reader's card commands D to O. Key type "60" is key A, "61" key B; H to O carry
+    ''' the key after the type, or use the login key when it is left out.
+    ''' </summary>
+    Private Function AnswerMifare(letter As String, args As String) As String
+        Dim Fail As String = letter & "10"
+        Dim Type As Integer = KeyType(Left(args, 2))
+        Select Case letter
+            Case "D"
+                ' Type, key, sector, the key again.
+                If Type < 0 OrElse args.Length <> 28 OrElse Not IsHex(args) OrElse args.Substring(2, 12) <> args.Substring(16) Then Return Fail
+                Dim Sector As Integer = Convert.ToInt32(args.Substring(14, 2), 16)
+                If Sector > 15 Then Return Fail
+                StoredKeys(Type * 16 + Sector) = args.Substring(2, 12).ToUpperInvariant()
+                Return "D00"
+            Case "E"
+                If Type < 0 OrElse args.Length <> 4 OrElse Not IsHex(args) OrElse Convert.ToInt32(args.Substring(2), 16) > 15 Then Return Fail
+                LoginKey = StoredKeys(Type * 16 + Convert.ToInt32(args.Substring(2), 16))
+                Return "E00"
+            Case "F"
+                If args.Length <> 12 OrElse Not IsHex(args) Then Return Fail
+                LoginKey = args.ToUpperInvariant()
+                Return "F00"
+            Case "G"
+                Return "G00" & CardId
+        End Select
+        ' The length of each command's own fields after the type and the key.
+        Dim Index As Integer = "HIJKLMNO".IndexOf(letter)
+        Dim Tail As Integer = {2, 34, 2, 10, 10, 10, 2, 4}(Index)
+        If Type < 0 OrElse (args.Length <> Tail + 2 AndAlso args.Length <> Tail + 14) OrElse Not IsHex(args) Then Return Fail
+        Dim Key As String = If(args.Length = Tail + 14, args.Substring(2, 12).ToUpperInvariant(), LoginKey)
+        Dim Fields As String = args.Substring(args.Length - Tail).ToUpperInvariant()
+        ' An absolute block number, or the first sector for N and O.
+        Dim First As Integer = Convert.ToInt32(Fields.Substring(0, 2), 16)
+        Dim Count As Integer = If(letter = "O", Convert.ToInt32(Fields.Substring(2, 2), 16), 1)
+        If Key <> CardKey OrElse First + Count > If(letter >= "N", 16, 64) OrElse Count < 1 Then Return Fail
+        Select Case letter
+            Case "H"
+                Return "H00" & CardBlocks(First)
+            Case "I"
+                CardBlocks(First) = Fields.Substring(2)
+                Return "I00"
+            Case "J"
+                Return "J00" & CardBlocks(First).Substring(0, 8)
+            Case "N", "O"
+                Return letter & "00" & String.Concat(CardBlocks.Skip(First * 4).Take(Count * 4))
+        End Select
+        ' K writes the value (the block's first 4 bytes), L adds to it and M takes from it.
+        Dim Value As Long = Convert.ToInt64(Fields.Substring(2), 16)
+        Dim Old As Long = Convert.ToInt64(CardBlocks(First).Substring(0, 8), 16)
+        If letter = "L" Then Value = Old + Value
+        If letter = "M" Then Value = Old - Value
+        Dim Text As String = (Value And &HFFFFFFFFL).ToString("X8")
+        CardBlocks(First) = Text & CardBlocks(First).Substring(8)
+        Return letter & "00" & Text
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
