@@ -141,8 +141,9 @@ Public Class ReaderStandIn
             Case "V"
                 Replies.Add("V" & FirmwareVersion)
             Case "W"
-                If Args.Length = 14 Then
-                    ClockOffset = DateTime.ParseExact(Args, "yyyyMMddHHmmss", Nothing) - DateTime.Now
+                Dim SetTo As DateTime
+                If DateTime.TryParseExact(Args, "yyyyMMddHHmmss", Nothing, Globalization.DateTimeStyles.None, SetTo) Then
+                    ClockOffset = SetTo - DateTime.Now
                 End If
                 Replies.Add("W" & Clock())
             Case "X"
