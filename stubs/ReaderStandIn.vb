@@ -193,15 +193,18 @@ Public Class ReaderStandIn
             Case "J"
                 Return "J00" & Afi & Dsfid & CardId & "03" & "1B"
             Case "K"
-                ' With a value it writes the AFI, without one it locks it; once locked, both fail.
-                If AfiLocked OrElse (Rest <> "" AndAlso (Rest.Length <> 2 OrElse Not IsHex(Rest))) Then Return "K10"
-                If Rest = "" Then AfiLocked = True Else Afi = Rest
-                Return "K00"
+                Return "K" & WriteOrLock(Afi, AfiLocked, Rest)
             Case Else
-                If DsfidLocked OrElse (Rest <> "" AndAlso (Rest.Length <> 2 OrElse Not IsHex(Rest))) Then Return "L10"
-                If Rest = "" Then DsfidLocked = True Else Dsfid = Rest
-                Return "L00"
+                Return "L" & WriteOrLock(Dsfid, DsfidLocked, Rest)
         End Select
+    End Function
+
+    ' K and L: with a value it writes the AFI or DSFID, without one it locks it; once locked, both
+    ' fail. Returns the status.
+    Private Shared Function WriteOrLock(ByRef value As String, ByRef locked As Boolean, rest As String) As String
+        If locked OrElse (rest <> "" AndAlso (rest.Length <> 2 OrElse Not IsHex(rest))) Then Return "10"
+        If rest = "" Then locked = True Else value = rest
+        Return "00"
     End Function
 
     Private Shared Function KeyType(text As String) As Integer
@@ -224,8 +227,10 @@ Public Class ReaderStandIn
                 StoredKeys(Type * 16 + Sector) = args.Substring(2, 12).ToUpperInvariant()
                 Return "D00"
             Case "E"
-                If Type < 0 OrElse args.Length <> 4 OrElse Not IsHex(args) OrElse Convert.ToInt32(args.Substring(2), 16) > 15 Then Return Fail
-                LoginKey = StoredKeys(Type * 16 + Convert.ToInt32(args.Substring(2), 16))
+                If Type < 0 OrElse args.Length <> 4 OrElse Not IsHex(args) Then Return Fail
+                Dim Stored As Integer = Convert.ToInt32(args.Substring(2), 16)
+                If Stored > 15 Then Return Fail
+                LoginKey = StoredKeys(Type * 16 + Stored)
                 Return "E00"
             Case "F"
                 If args.Length <> 12 OrElse Not IsHex(args) Then Return Fail
