@@ -268,12 +268,13 @@ Public Class EVRIRO
                 ' included. A 10-byte packet yields the 6 characters at indexes 1 to 6. Any other
                 ' packet loses only the trailing CR. Encoding.Default is the system ANSI code
                 ' page, so bytes above &H7F decode according to the machine's regional settings.
+                ' A packet that leaves no text, such as a truncated &H2 packet, is dropped.
                 If BuffTmp(0) = &H2 Then
-                    StTmp = New String(System.Text.Encoding.Default.GetChars(BuffTmp, 1, BuffTmp.Length - 4))
+                    StTmp = New String(System.Text.Encoding.Default.GetChars(BuffTmp, 1, Math.Max(BuffTmp.Length - 4, 0)))
                 Else
                     StTmp = New String(System.Text.Encoding.Default.GetChars(BuffTmp, 0, BuffTmp.Length - 1))
                 End If
-                CheckData(StTmp)
+                If StTmp <> "" Then CheckData(StTmp)
             Else
                 ' Sleeps 1 ms while the queue is empty instead of spinning a core.
                 System.Threading.Thread.Sleep(1)
@@ -302,18 +303,19 @@ Public Class EVRIRO
         ' "10" is failure.
         Select Case FirststTmp
             Case "A" '自動傳送模式
-                If SendDataTmp.Length = 1 Then
+                If SendDataTmp.Length = 1 AndAlso [Enum].IsDefined(GetType(AutoSendTagSNRModeState), Asc(SendDataTmp)) Then
                     ' Asc of the one-character reply is the enum value. Substring(3) drops the
-                    ' "A0_" style prefix, so a reply of "3" is reported as "KeyboardMode".
+                    ' "A0_" style prefix, so a reply of "3" is reported as "KeyboardMode". A
+                    ' character that is no mode raises no event.
                     AutoSendTagSNRMode = Asc(SendDataTmp)
                     SendEvent(ReadDataMsgEnum.AutoSendMode, AutoSendTagSNRMode.ToString().Substring(3))
                 End If
             Case "B" '設定動作模式
-                If SendDataTmp.Length = 1 Then
+                If SendDataTmp.Length = 1 AndAlso [Enum].IsDefined(GetType(SetActionTypeState), Asc(SendDataTmp)) Then
                     SetActionType = Asc(SendDataTmp)
-                    ' The prefix here is four characters but Substring(3) drops only three, so a
-                    ' reply of "1" is reported as "_Beep_GreenLED_03Sec".
-                    SendEvent(ReadDataMsgEnum.SetActionType, SetActionType.ToString.Substring(3))
+                    ' Substring(4) drops the four-character "m01_" style prefix, so a reply of "1"
+                    ' is reported as "Beep_GreenLED_03Sec".
+                    SendEvent(ReadDataMsgEnum.SetActionType, SetActionType.ToString.Substring(4))
                 End If
             Case "C" '讀卡資料命令
                 ' Read replies are decoded by payload length. Lengths other than 2, 4 and 18 are
@@ -407,10 +409,11 @@ Public Class EVRIRO
                         Dim DSFID As String
                         Dim AFI As String
                         ' A success payload is the status, then 2, 2 and 16 characters, reported
-                        ' as "AFI;DSFID;TagID". Status "01" reports nothing.
-                        TagIDState = SendDataTmp.Substring(0, 2)
+                        ' as "AFI;DSFID;TagID". Status "01", and a shorter success, report nothing.
+                        TagIDState = Mid(SendDataTmp, 1, 2)
                         Select Case TagIDState
                             Case "00"
+                                If SendDataTmp.Length < 22 Then Exit Select
                                 AFI = SendDataTmp.Substring(2, 2)
                                 DSFID = SendDataTmp.Substring(4, 2)
                                 TagID = SendDataTmp.Substring(6, 16)
@@ -421,7 +424,7 @@ Public Class EVRIRO
                                 SendEvent(ReadDataMsgEnum.IC_Inventory, "Fail")
                         End Select
                     Case SelectModule_enum.Mifare
-                        TagIDState = SendDataTmp.Substring(0, 2)
+                        TagIDState = Mid(SendDataTmp, 1, 2)
                         Select Case TagIDState
                             Case "00"
                                 Dim SNR As String = SendDataTmp.Substring(2)
@@ -499,7 +502,8 @@ Public Class EVRIRO
 
                                 ' Fields are cut at offsets 2, 4, 6 (16 characters), 22 and 24 and
                                 ' joined with ";" in that order, so a success payload needs at
-                                ' least 26 characters.
+                                ' least 26 characters; a shorter one reports nothing.
+                                If SendDataTmp.Length < 26 Then Exit Select
                                 TagID = SendDataTmp.Substring(2, 2)
                                 DSFID = SendDataTmp.Substring(4, 2)
                                 AFI = SendDataTmp.Substring(6, 16)
@@ -510,13 +514,14 @@ Public Class EVRIRO
                                 SendEvent(ReadDataMsgEnum.IC_ReadTagInformation, "Fail")
                         End Select
                     Case SelectModule_enum.Mifare
-                        TagIDState = SendDataTmp.Substring(0, 2)
+                        TagIDState = Mid(SendDataTmp, 1, 2)
                         Select Case TagIDState
                             Case "00"
                                 SendEvent(ReadDataMsgEnum.M1_ReadBlockValue, SendDataTmp.Substring(2))
                             Case "10"
                                 SendEvent(ReadDataMsgEnum.M1_ReadBlockValue, "Fail")
-                            ' In Mifare mode any other status is tried as a bare tag ID.
+                            ' In Mifare mode any other status, or a payload under two characters, is
+                            ' tried as a bare tag ID.
                             Case Else
                                 CheckTagID(SendDataTmp)
                         End Select
@@ -535,7 +540,7 @@ Public Class EVRIRO
                                 SendEvent(ReadDataMsgEnum.IC_WriteLockAFI, "Fail")
                         End Select
                     Case SelectModule_enum.Mifare
-                        TagIDState = SendDataTmp.Substring(0, 2)
+                        TagIDState = Mid(SendDataTmp, 1, 2)
                         Select Case TagIDState
                             Case "00"
                                 SendEvent(ReadDataMsgEnum.M1_WrieBlockValue, SendDataTmp.Substring(2))
@@ -560,7 +565,7 @@ Public Class EVRIRO
                                 SendEvent(ReadDataMsgEnum.IC_WriteLockDSFID, "Fail")
                         End Select
                     Case SelectModule_enum.Mifare
-                        TagIDState = SendDataTmp.Substring(0, 2)
+                        TagIDState = Mid(SendDataTmp, 1, 2)
                         Select Case TagIDState
                             Case "00"
                                 SendEvent(ReadDataMsgEnum.M1_Increment, SendDataTmp.Substring(2))
@@ -575,7 +580,7 @@ Public Class EVRIRO
             Case "M"
                 Select Case _SelectModule
                     Case SelectModule_enum.Mifare
-                        TagIDState = SendDataTmp.Substring(0, 2)
+                        TagIDState = Mid(SendDataTmp, 1, 2)
                         Select Case TagIDState
                             Case "00"
                                 SendEvent(ReadDataMsgEnum.M1_Decrement, SendDataTmp.Substring(2))
