@@ -161,6 +161,7 @@ Public Class EVRIRO
             _uSP.GetData(Data)
         Catch ex As Exception
             MsgBox(ex.Message)
+            Exit Sub
         End Try
         GetPacket(Data)
     End Sub
@@ -184,8 +185,11 @@ Public Class EVRIRO
                     If .State Then
                         ' The packet queue and worker thread exist only after a successful
                         ' connect. Until then SendToReader ignores every call.
-                        _GetPacketBuff = New ArrayList
+                        ' The serial thread adds to the queue while the worker takes from it.
+                        _GetPacketBuff = ArrayList.Synchronized(New ArrayList)
                         _CheckPacke_Th = New Threading.Thread(AddressOf CheckPackeData)
+                        ' A background worker does not keep the process alive without Close.
+                        _CheckPacke_Th.IsBackground = True
                         ' The flag is set before Start so the worker loop does not exit on its
                         ' first check.
                         _CheckPacke_Th_Flag = True
@@ -196,6 +200,7 @@ Public Class EVRIRO
                         _uSP = Nothing
                     End If
                 Catch ex As Exception
+                    _uSP = Nothing
                     SendEvent(ReadDataMsgEnum.Error, ex.Message)
                 End Try
             End With
@@ -205,7 +210,8 @@ Public Class EVRIRO
     Public Sub Close()
         If _uSP IsNot Nothing Then
             _uSP.Close()
-            ' Clearing the flag ends the worker loop at its next check. The thread is not joined.
+            ' Clearing the flag, or dropping the queue, ends the worker loop at its next check, even
+            ' when a Connect follows at once. The thread is not joined.
             _CheckPacke_Th_Flag = False
             _uSP = Nothing
             _GetPacketBuff = Nothing
@@ -257,13 +263,14 @@ Public Class EVRIRO
     Private Sub CheckPackeData()
         Dim StTmp As String
         Dim BuffTmp() As Byte
+        Dim PacketBuff As ArrayList = _GetPacketBuff
 
         ' Runs on its own thread and takes queued packets oldest first, so every reply is decoded
-        ' and reported here.
-        While _CheckPacke_Th_Flag = True
-            If _GetPacketBuff.Count > 0 Then
-                BuffTmp = _GetPacketBuff(0)
-                _GetPacketBuff.RemoveAt(0)
+        ' and reported here. It serves the queue of the Connect that started it, until Close.
+        While _CheckPacke_Th_Flag = True AndAlso PacketBuff Is _GetPacketBuff
+            If PacketBuff.Count > 0 Then
+                BuffTmp = PacketBuff(0)
+                PacketBuff.RemoveAt(0)
                 ' A packet starting with &H2 loses that byte and its last three bytes, the CR
                 ' included. A 10-byte packet yields the 6 characters at indexes 1 to 6. Any other
                 ' packet loses only the trailing CR. Encoding.Default is the system ANSI code
