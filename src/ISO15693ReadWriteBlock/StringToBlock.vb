@@ -131,9 +131,9 @@ Friend Class StringToBlock
         Dim tmpChar_Readonly As Byte() = TextEncode_.GetBytes(vbNullChar)
         Dim tmpHexValue As Byte() = WriteData
 
-        ' This is a fixed 108-byte image, so shorter input is padded and longer input is cut. 108
-        ' bytes give 216 hex chars, which is 27 blocks of 4 bytes.
-        Dim RO_char_Buffer(107) As Byte
+        ' This is a fixed 112-byte image, as in the string overloads, so shorter input is padded
+        ' and longer input is cut. 112 bytes give 224 hex chars, which is 28 blocks of 4 bytes.
+        Dim RO_char_Buffer(111) As Byte
         For i As Integer = 0 To RO_char_Buffer.Length - 1
             If i > tmpHexValue.Length - 1 Then
                 RO_char_Buffer(i) = tmpChar_Readonly(0)
