@@ -15,6 +15,8 @@ Friend Class USerialPort
     Private _ComPort_Setting As String = "9600,n,8,1"
     Private _ComPort_Port As String = "COM1"
     Private _Encoding As System.Text.Encoding = System.Text.Encoding.Default
+    ' Keeps the bytes of a character split across reads until the rest arrives.
+    Private _Decoder As System.Text.Decoder = _Encoding.GetDecoder()
     Public Event DataReceived(ByVal sender As Object) 'Port接收到Data可以讀取
     Public Property Setting() As String
             Get
@@ -89,6 +91,7 @@ Friend Class USerialPort
             End Get
             Set(ByVal value As System.Text.Encoding)
                 _Encoding = value
+                _Decoder = value.GetDecoder()
             End Set
         End Property
         Public ReadOnly Property GetPortNames() As String()
@@ -141,7 +144,9 @@ Friend Class USerialPort
         Public Sub GetData(ByRef Data As String)
             Dim RO_CommBudder_Readonly() As Byte
             GetData(RO_CommBudder_Readonly)
-            Data = _Encoding.GetChars(RO_CommBudder_Readonly)
+            Dim Chars(_Decoder.GetCharCount(RO_CommBudder_Readonly, 0, RO_CommBudder_Readonly.Length) - 1) As Char
+            _Decoder.GetChars(RO_CommBudder_Readonly, 0, RO_CommBudder_Readonly.Length, Chars, 0)
+            Data = Chars
         End Sub
         Public Sub GetData(ByRef bytes() As Byte)
         ' Only bytes already buffered are read, which may be part of a reply, and an empty buffer
