@@ -84,7 +84,7 @@ Public Class Form1
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
         ' Sends 14 digits, date then time, as yyyyMMddHHmmss.
-        bt.SetDateTime_V2Only(Format(Now, "yyyyMMdd") & Format(Now, "HHmmss")) '設定日期時間
+        bt.SetDateTime_V2Only(Format(Now, "yyyyMMddHHmmss")) '設定日期時間
     End Sub
 
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click

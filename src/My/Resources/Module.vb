@@ -45,7 +45,10 @@ Module RegistryOptionModule
     Function ReadRegistry() As String
         Dim myKey As RegistryKey = Registry.CurrentUser.CreateSubKey(subkey)
         ' Returns "" when PortName has never been written.
-        ReadRegistry = myKey.CreateSubKey("EVRIRO").GetValue("PortName", "")
+        With myKey.CreateSubKey("EVRIRO")
+            ReadRegistry = .GetValue("PortName", "")
+            .Close()
+        End With
         myKey.Close()
     End Function
     ''' <summary>
@@ -53,7 +56,10 @@ Module RegistryOptionModule
     ''' </summary>
     Sub WriteRegistry(Data As String)
         Dim myKey As RegistryKey = Registry.CurrentUser.CreateSubKey(subkey)
-        myKey.CreateSubKey("EVRIRO").SetValue("PortName", Data)
+        With myKey.CreateSubKey("EVRIRO")
+            .SetValue("PortName", Data)
+            .Close()
+        End With
         myKey.Close()
     End Sub
 
