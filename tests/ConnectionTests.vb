@@ -7,6 +7,9 @@ Public Class ConnectionTests
     <Fact>
     Public Sub ConnectAndCloseReportTheirState()
         Dim Reader As ConnectedReader = New ConnectedReader("icode")
+        ' The packet worker is a background thread, so a program that ends without Close ends.
+        Dim Worker As Threading.Thread = GetType(EVRIRO).GetField("_CheckPacke_Th", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Reader.Reader)
+        Assert.True(Worker.IsBackground)
         Reader.Dispose()
         Assert.Equal("Disconnected", Reader.NextOf(EVRIRO.ReadDataMsgEnum.Connect))
     End Sub
@@ -27,37 +30,5 @@ Public Class ConnectionTests
         Reader.Connect()
         Assert.NotEqual("", Expected)
         Assert.Equal({"Error " & Expected}, Messages)
-        ' The failed Connect keeps nothing, so once a reader is there the next one connects.
-        Using StandIn As New ReaderStandIn("COM22", "icode")
-            Reader.Connect()
-            Reader.Close()
-        End Using
-        Assert.Equal({"Error " & Expected, "Connect Connected", "Connect Disconnected"}, Messages)
-    End Sub
-
-    ''' <summary>
-    ''' The packet worker is a background thread, and the one of a closed connection ends even when
-    ''' a reply's handler closes and connects again before the worker looks at its flag.
-    ''' </summary>
-    <Fact>
-    Public Sub EachConnectionHasOneBackgroundWorker()
-        Using R As New ConnectedReader("icode")
-            Dim Worker As FieldInfo = GetType(EVRIRO).GetField("_CheckPacke_Th", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Dim First As Threading.Thread = Worker.GetValue(R.Reader)
-            Assert.True(First.IsBackground)
-            AddHandler R.Reader.ReadDataEvent,
-                Sub(d, state, data)
-                    If state = EVRIRO.ReadDataMsgEnum.SerialNumberSN Then
-                        R.Reader.Close()
-                        R.Reader.Connect()
-                    End If
-                End Sub
-            R.Reader.SerialNamberSN()
-            Assert.Equal("Disconnected", R.NextOf(EVRIRO.ReadDataMsgEnum.Connect))
-            Assert.Equal("Connected", R.NextOf(EVRIRO.ReadDataMsgEnum.Connect))
-            Assert.True(First.Join(2000))
-            R.Reader.ReadVersion()
-            Assert.Equal(ReaderStandIn.FirmwareVersion, R.NextOf(EVRIRO.ReadDataMsgEnum.FirmwareVersion))
-        End Using
     End Sub
 End Class

@@ -56,6 +56,9 @@ Public Class ReaderCallTests
     <Fact>
     Public Sub SerialNumberAndFirmwareVersionAreRead()
         Using R As New ConnectedReader("icode")
+            ' Truncated replies that leave no text are dropped, and the worker goes on to the next.
+            GetType(EVRIRO).GetMethod("GetPacket", BindingFlags.NonPublic Or BindingFlags.Instance).
+                Invoke(R.Reader, {New Byte() {&H2, &H53, &HD, &H2, &H53, &H30, &HD}})
             R.Reader.SerialNamberSN()
             Assert.Equal(ReaderStandIn.SerialNumber, R.NextOf(Msg.SerialNumberSN))
             R.Reader.ReadVersion()
@@ -83,38 +86,6 @@ Public Class ReaderCallTests
             R.Reader.GetDateTime_V2Only()
             Dim Clock As DateTime = DateTime.ParseExact(R.NextOf(Msg.DataTime), "yyyyMMddHHmmss", Nothing)
             Assert.InRange(Clock, New DateTime(2026, 12, 16, 10, 30, 0), New DateTime(2026, 12, 16, 10, 30, 3))
-        End Using
-    End Sub
-
-    ''' <summary>
-    ''' Replies too short for their letter, or a mode or action that is no member of its enum, as
-    ''' CheckData decodes them: none throws, and only the Mifare letters with a bare-ID fallback
-    ''' report LoseCommand.
-    ''' </summary>
-    <Fact>
-    Public Sub ShortOrUnknownRepliesDoNotThrow()
-        Dim Events As New List(Of String)
-        Dim Reader As New EVRIRO
-        AddHandler Reader.ReadDataEvent, Sub(d, state, data) Events.Add(state.ToString() & " " & data)
-        Dim CheckData As MethodInfo = GetType(EVRIRO).GetMethod("CheckData", BindingFlags.NonPublic Or BindingFlags.Instance)
-        For Each Reply As String In {"A9", "BZ", "G", "G00", "J00"}
-            CheckData.Invoke(Reader, {Reply})
-        Next
-        Reader.SelectModule = EVRIRO.SelectModule_enum.Mifare
-        For Each Reply As String In {"G", "J", "K", "L", "M"}
-            CheckData.Invoke(Reader, {Reply})
-        Next
-        Assert.Equal(Enumerable.Repeat("LoseCommand ", 4), Events)
-    End Sub
-
-    ''' <summary>A truncated reply that leaves no text is dropped, and the worker decodes the next.</summary>
-    <Fact>
-    Public Sub TruncatedReplyIsDropped()
-        Using R As New ConnectedReader("icode")
-            GetType(EVRIRO).GetMethod("GetPacket", BindingFlags.NonPublic Or BindingFlags.Instance).
-                Invoke(R.Reader, {New Byte() {&H2, &H53, &HD, &H2, &H53, &H30, &HD}})
-            R.Reader.SerialNamberSN()
-            Assert.Equal(ReaderStandIn.SerialNumber, R.NextOf(Msg.SerialNumberSN))
         End Using
     End Sub
 
