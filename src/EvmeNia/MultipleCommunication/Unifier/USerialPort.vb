@@ -80,9 +80,8 @@ Friend Class USerialPort
     End Property
     Public ReadOnly Property State() As Integer
             Get
-                If _SerialPort Is Nothing Then Return 0
-                ' 7 means open and 0 means closed.
-                Return IIf(_SerialPort.IsOpen = True, 7, 0)
+                If _SerialPort Is Nothing Then Return MCommunicationStates.Closed
+                Return IIf(_SerialPort.IsOpen, MCommunicationStates.Connected, MCommunicationStates.Closed)
             End Get
         End Property
         Public Property Encoding() As System.Text.Encoding
