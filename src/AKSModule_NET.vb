@@ -115,7 +115,6 @@ Module AKSModule_NET
         Dim Maks As Integer
         Dim St As String
         Dim Konversi As String
-        Dim I As Integer
         Ganti = 1
         Konversi = ""
         St = ""
@@ -169,7 +168,6 @@ Module AKSModule_NET
         Dim I As Integer
         Dim Sign As Boolean
         Dim CarryOn As Boolean
-        Dim AO As Integer
         NewVal = S
         Sign = False
         CarryOn = False

@@ -22,7 +22,7 @@ Module EVRIRO0200Module
     End Function
     '切換設定模式, 自動與誰(身分別) & 模式:[00]模擬200
     Public Function AutoSendMode_Command(ByVal mode As String) As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "A"
         ' The mode text is appended after "A" unchanged, so "00" gives the payload "A00".
         Data = DTmp & mode
@@ -33,7 +33,7 @@ Module EVRIRO0200Module
 
     '設定讀取動作類型
     Public Function SetActionType_Command() As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "B"
         Data = DTmp
         Data = AKSModule_NET.strAsciiTostrHex(Data)
@@ -44,7 +44,7 @@ Module EVRIRO0200Module
     '開 G1:水溫
     '關 G0
     Public Function SetActionType_Command(ByVal SetActionType As String) As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "B"
         ' SetActionType is appended as given, so "G1" gives the payload "BG1".
         Data = DTmp & SetActionType
@@ -56,7 +56,7 @@ Module EVRIRO0200Module
 
     '讀取資料
     Public Function ReadData_Command() As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String
         DTmp = "C"
         Data = DTmp
         ' As with "A", Bcc on the one-letter "C" matches HexBcc("43"): 01 Xor 43 = 42.
@@ -65,7 +65,7 @@ Module EVRIRO0200Module
 
     '讀取讀卡機參數
     Public Function Readerparmeter_Command(ByVal Parameter As String, Optional ByVal Value As String = "") As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "R"
         ' An empty Value appends nothing, so only "R" and Parameter are sent.
         Data = DTmp & Parameter & Value
@@ -76,7 +76,7 @@ Module EVRIRO0200Module
 
     '讀取序號
     Public Function SerialNamberSN_Command() As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "S"
         Data = DTmp
         Data = AKSModule_NET.strAsciiTostrHex(Data)
@@ -86,7 +86,7 @@ Module EVRIRO0200Module
 
     '設定讀卡機ID
     Public Function NetworkID_Command(Optional ByVal ID As String = "") As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "T"
         ' With the default empty ID, only the letter "T" is sent.
         Data = DTmp & ID
@@ -97,7 +97,7 @@ Module EVRIRO0200Module
 
     '讀取韌體版本
     Public Function ReadFirmwareVersion_Command() As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "V"
         Data = DTmp
         Data = AKSModule_NET.strAsciiTostrHex(Data)
@@ -107,7 +107,7 @@ Module EVRIRO0200Module
 
     '讀取時間
     Public Function GetDateTime_V2Only_Command() As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "W"
         Data = DTmp
         Data = AKSModule_NET.strAsciiTostrHex(Data)
@@ -117,7 +117,7 @@ Module EVRIRO0200Module
 
     '設置日期及時間
     Public Function SetDateTime_V2Only_Command(ByVal DateTime As String) As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "W"
         ' This uses the same "W" letter as GetDateTime_V2Only_Command; only the appended DateTime
         ' text tells the two frames apart.
@@ -129,7 +129,7 @@ Module EVRIRO0200Module
 
     'Get Log Number(Just for V2 Reader)
     Public Function GetLogNumber_V2Only_Command() As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "X"
         Data = DTmp
         Data = AKSModule_NET.strAsciiTostrHex(Data)
@@ -139,7 +139,7 @@ Module EVRIRO0200Module
 
     'Read One Log(Just for V2 Reader)
     Public Function ReadOneLog_V2Only_Command(ByVal No As String) As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "X"
         ' This uses the same "X" letter as GetLogNumber_V2Only_Command; only the appended No text
         ' tells the two frames apart.
@@ -151,7 +151,7 @@ Module EVRIRO0200Module
 
     'Delete All Log(Just for V2 Reader)
     Public Function DeleteAllLog_V2Only_Command(ByVal Check As String) As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "Y"
         Data = DTmp & Check
         Data = AKSModule_NET.strAsciiTostrHex(Data)
@@ -163,7 +163,7 @@ Module EVRIRO0200Module
 
     '讀取ICTag
     Public Function IC_ReadTagSNR_Command() As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         ' IC_ReadTagSNR_Command and Mifate_ReadCardSNR_Command build the identical "G" frame.
         DTmp = "G"
         Data = DTmp
@@ -174,7 +174,7 @@ Module EVRIRO0200Module
 
     '讀取TagBlock資料字串
     Public Function IC_ReadTagBlockData_Command(ByVal UID As String, ByVal first As String, ByVal Block As String) As String
-        Dim DTmp As String, Data As String, DTmp1 As String, Data1 As String
+        Dim DTmp As String, Data As String, Data1 As String
         DTmp = "H"
         ' The letters H to L are also used by the Mifare builders below with a different argument
         ' layout, so the caller must pick the builder that matches the card type.
@@ -186,7 +186,7 @@ Module EVRIRO0200Module
 
     '寫入TagBlock資料字串
     Public Function IC_WriteTagBlockData_Command(ByVal UID As String, ByVal first As String, ByVal Block As String, ByVal Data As String) As String
-        Dim DTmp As String, data1 As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, data2 As String
         DTmp = "I"
         data1 = DTmp & UID & first & Block & Data
         data1 = AKSModule_NET.strAsciiTostrHex(data1)
@@ -197,7 +197,7 @@ Module EVRIRO0200Module
 
     '讀取Tag資訊
     Public Function IC_ReadTagInformation_Command(ByVal UID As String) As String
-        Dim DTmp As String, data1 As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, data2 As String
         DTmp = "J"
         data1 = DTmp & UID
         data1 = AKSModule_NET.strAsciiTostrHex(data1)
@@ -207,7 +207,7 @@ Module EVRIRO0200Module
 
     'AFI寫入
     Public Function IC_AFI_Lock_Command(ByVal UID As String) As String
-        Dim DTmp As String, data1 As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, data2 As String
         DTmp = "K"
         data1 = DTmp & UID
         data1 = AKSModule_NET.strAsciiTostrHex(data1)
@@ -217,7 +217,7 @@ Module EVRIRO0200Module
 
     'AFI Write(Just for V2 Reader)
     Public Function IC_AFI_Write_Command(ByVal UID As String, ByVal AFI As String) As String
-        Dim DTmp As String, data1 As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, data2 As String
         DTmp = "K"
         ' Without AFI this is the same "K" frame as IC_AFI_Lock_Command, so an empty AFI sends the
         ' lock frame.
@@ -229,7 +229,7 @@ Module EVRIRO0200Module
 
     'DSFID寫入
     Public Function IC_DSFID_Lock_Command(ByVal UID As String) As String
-        Dim DTmp As String, data1 As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, data2 As String
         DTmp = "L"
         data1 = DTmp & UID
         data1 = AKSModule_NET.strAsciiTostrHex(data1)
@@ -239,7 +239,7 @@ Module EVRIRO0200Module
 
     'DSFID Write(Just for V2 Reader)
     Public Function IC_DSFID_Write_Command(ByVal UID As String, ByVal DSFID As String) As String
-        Dim DTmp As String, data1 As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, data2 As String
         DTmp = "L"
         ' Without DSFID this is the same "L" frame as IC_DSFID_Lock_Command, so an empty DSFID
         ' sends the lock frame.
@@ -252,7 +252,7 @@ Module EVRIRO0200Module
 
     '將KEY寫入EEPROM
     Public Function Mifate_WriteKeyToEEPROM_Command(ByVal KeyAB As Integer, ByVal Sector As Byte, ByVal Key As String) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "D"
         ' KeyAB 0 selects "60", and every other value, including negatives, selects "61". These
         ' are the MIFARE Classic authenticate-with-key-A and key-B codes.
@@ -270,7 +270,7 @@ Module EVRIRO0200Module
 
     '從內部EEPROM載入KEY
     Public Function Mifare_LoadKeyFromInternal_Command(ByVal KeyAB As Integer, ByVal Sector As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "E"
         Select Case KeyAB
             Case 0
@@ -287,7 +287,7 @@ Module EVRIRO0200Module
 
     '將KEY載入至卡機內部(Just for V2 Reader)
     Public Function Mifare_LoadKeyFromUserKey_Command(ByVal Key As String) As String
-        Dim DTmp As String, data1 As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, data2 As String
         DTmp = "F"
         data1 = DTmp & Key
         data1 = AKSModule_NET.strAsciiTostrHex(data1)
@@ -297,7 +297,7 @@ Module EVRIRO0200Module
 
     '讀取CardSNR
     Public Function Mifate_ReadCardSNR_Command() As String
-        Dim DTmp As String, data1 As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, data2 As String
         DTmp = "G"
         data1 = DTmp
         data1 = AKSModule_NET.strAsciiTostrHex(data1)
@@ -307,7 +307,7 @@ Module EVRIRO0200Module
 
     '讀取Block資料
     Public Function Mifare_ReadCardData_Command(ByVal KeyAB As Integer, ByVal Block As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "H"
         Select Case KeyAB
             Case 0
@@ -325,7 +325,7 @@ Module EVRIRO0200Module
 
     'Read Card Data From Key Type Door
     Public Function Mifare_ReadCardData_Command(ByVal KeyAB As Integer, ByVal Key As String, ByVal Block As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "H"
         Select Case KeyAB
             Case 0
@@ -342,7 +342,7 @@ Module EVRIRO0200Module
 
     '將資料寫入指定Block
     Public Function Mifare_WriteCardData_Command(ByVal KeyAB As Integer, ByVal Block As Byte, ByVal Data As String) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "I"
         Select Case KeyAB
             Case 0
@@ -358,7 +358,7 @@ Module EVRIRO0200Module
 
     'Write Card Data From Key Type Door
     Public Function Mifare_WriteCardData_Command(ByVal KeyAB As Integer, ByVal Key As String, ByVal Block As Byte, ByVal Data As String) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "I"
         Select Case KeyAB
             Case 0
@@ -374,7 +374,7 @@ Module EVRIRO0200Module
 
     '讀取Block內的Value
     Public Function Mifare_ReadBlockVaule_Command(ByVal KeyAB As Integer, ByVal Block As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "J"
         Select Case KeyAB
             Case 0
@@ -390,7 +390,7 @@ Module EVRIRO0200Module
 
     'Read Value Of Block From Key Type Door
     Public Function Mifare_ReadBlockVaule_Command(ByVal KeyAB As Integer, ByVal Key As String, ByVal Block As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "J"
         Select Case KeyAB
             Case 0
@@ -406,7 +406,7 @@ Module EVRIRO0200Module
 
     '將Value寫入指定Block
     Public Function Mifare_WriteBlockValue_Command(ByVal KeyAB As Integer, ByVal Block As Byte, ByVal Value As Integer) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "K"
         Select Case KeyAB
             Case 0
@@ -424,7 +424,7 @@ Module EVRIRO0200Module
 
     'Write Value From Key Type Door
     Public Function Mifare_WriteBlockValue_Command(ByVal KeyAB As Integer, ByVal Key As String, ByVal Block As Byte, ByVal Value As Integer) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "K"
         Select Case KeyAB
             Case 0
@@ -440,7 +440,7 @@ Module EVRIRO0200Module
 
     '將Block內的Value增加
     Public Function Mifate_IncrementBlockValue_Command(ByVal KeyAB As Integer, ByVal Block As Byte, ByVal Value As Integer) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "L"
         Select Case KeyAB
             Case 0
@@ -458,7 +458,7 @@ Module EVRIRO0200Module
 
     'Increment Value From Key Type Door
     Public Function Mifate_IncrementBlockValue_Command(ByVal KeyAB As Integer, ByVal Key As String, ByVal Block As Byte, ByVal Value As Integer) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "L"
         Select Case KeyAB
             Case 0
@@ -474,7 +474,7 @@ Module EVRIRO0200Module
 
     '將Block內的Value減少
     Public Function Mifate_DecrementBlockValue_Command(ByVal KeyAB As Integer, ByVal Block As Byte, ByVal Value As Integer) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "M"
         Select Case KeyAB
             Case 0
@@ -492,7 +492,7 @@ Module EVRIRO0200Module
 
     'Decrement Value Of Block From Key Type Door
     Public Function Mifate_DecrementBlockValue_Command(ByVal KeyAB As Integer, ByVal Key As String, ByVal Block As Byte, ByVal Value As Integer) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "M"
         Select Case KeyAB
             Case 0
@@ -508,7 +508,7 @@ Module EVRIRO0200Module
 
     '讀取卡片Page資料
     Public Function Mifare_ReadCardPageData_Command(ByVal KeyAB As Integer, ByVal Sector As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "N"
         Select Case KeyAB
             Case 0
@@ -524,7 +524,7 @@ Module EVRIRO0200Module
 
     'Read Card Page Data From Key Type Door
     Public Function Mifare_ReadCardPageData_Command(ByVal KeyAB As Integer, ByVal Key As String, ByVal Sector As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "N"
         Select Case KeyAB
             Case 0
@@ -540,7 +540,7 @@ Module EVRIRO0200Module
 
     '讀取卡片Multi-Page資料
     Public Function Mifare_ReadCardMultiPageData_Command(ByVal KeyAB As Integer, ByVal Start As Byte, ByVal Number As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "O"
         Select Case KeyAB
             Case 0
@@ -557,7 +557,7 @@ Module EVRIRO0200Module
 
     'Read Card Multiple Page Data From Key Type Door
     Public Function Mifare_ReadCardMultiPageData_Command(ByVal KeyAB As Integer, ByVal Key As String, ByVal Start As Byte, ByVal Number As Byte) As String
-        Dim DTmp As String, data1 As String, type As String, DTmp1 As String, data2 As String
+        Dim DTmp As String, data1 As String, type As String, data2 As String
         DTmp = "O"
         Select Case KeyAB
             Case 0
@@ -594,7 +594,6 @@ Module EVRIRO0200Module
     '計算檢查碼 Hex, newBCC
     Public Function HexBcc(ByVal strtmp As String) As String '計算檢查碼 Hex, newBCC
         Dim i As Integer, BCCValue As Byte
-        Dim Data As String
         ' Starting from &H1 gives the same result as XORing the frame's leading 01 byte with the
         ' payload. For example, hex "4231" gives 01 Xor 42 Xor 31 = 72.
         BCCValue = &H1
@@ -642,7 +641,7 @@ Module EVRIRO0200Module
         ' Empty inputs count as 0, so Val never sees a bare "&H".
         If value1 = "" Then value1 = "0"
         If value2 = "" Then value2 = "0"
-        Dim STHSTAT, RaidTemp, RaidHumidity As Single
+        Dim RaidTemp, RaidHumidity As Single
         ' The two top bits of value1 select which formula below is used.
         i = Val("&H" & value1) And &HC000
         i = Val("&H" & AKSModule_NET.Shr(Hex(i), 10))

@@ -129,17 +129,16 @@ Friend Class StringToBlock
         ' Only the first byte of the encoded null char is used as padding, so extra bytes from
         ' multi-byte encodings are dropped.
         Dim tmpChar_Readonly As Byte() = TextEncode_.GetBytes(vbNullChar)
-        Dim tmpHexValue As Byte() = WriteData
 
         ' This is a fixed 112-byte image, as in the string overloads, so shorter input is padded
         ' and longer input is cut. 112 bytes give 224 hex chars, which is 28 blocks of 4 bytes.
         Dim RO_char_Buffer(111) As Byte
         For i As Integer = 0 To RO_char_Buffer.Length - 1
-            If i > tmpHexValue.Length - 1 Then
+            If i > WriteData.Length - 1 Then
                 RO_char_Buffer(i) = tmpChar_Readonly(0)
             Else
 
-                RO_char_Buffer(i) = tmpHexValue(i)
+                RO_char_Buffer(i) = WriteData(i)
             End If
         Next
         Dim tmpdata As String = ArrayDecByteToHexCharString(RO_char_Buffer)
@@ -259,7 +258,6 @@ Friend Class StringToBlock
 
     End Sub
     Public Sub ReadWrite_DataEvent(ByVal Datetime As String, ByVal MsgState As EvmeNia.RFID.EVRIRO.ReadDataMsgEnum, ByVal MsgData As String)
-        Dim tmpstring As String
         Select Case MsgState
             Case EvmeNia.RFID.EVRIRO.ReadDataMsgEnum.Connect
 
@@ -267,7 +265,6 @@ Friend Class StringToBlock
 
 
             Case EvmeNia.RFID.EVRIRO.ReadDataMsgEnum.IC_TagID
-                tmpstring = MsgData
                 Select Case WorkState
                     Case RFIDWorkState_Type.ReadBlock
                         ' The first tag report fixes the target, or SelectCard if it is set, and
@@ -304,7 +301,6 @@ Friend Class StringToBlock
                 End Select
 
             Case EvmeNia.RFID.EVRIRO.ReadDataMsgEnum.IC_ReadBlock
-                tmpstring = MsgData
                 Select Case MsgData
                     Case "Fail"
                         If WorkState = RFIDWorkState_Type.ReadBlock Then
@@ -344,7 +340,6 @@ Friend Class StringToBlock
                         End If
                 End Select
             Case EvmeNia.RFID.EVRIRO.ReadDataMsgEnum.IC_WrtieBlock
-                tmpstring = MsgData
                 Select Case MsgData
 
                     Case "Fail"

@@ -301,7 +301,6 @@ Public Class EVRIRO
         Dim TagIDState As String
         Dim FirststTmp As String = strtmp.Substring(0, 1)
         Dim SendDataTmp As String = strtmp.Substring(1)
-        Dim nowState As ReadDataMsgEnum
         Dim AutoSendTagSNRMode As AutoSendTagSNRModeState
         Dim SetActionType As SetActionTypeState
         ' The first character picks the reply type and the rest is its payload. For the letters D

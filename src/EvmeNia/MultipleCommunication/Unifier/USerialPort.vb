@@ -134,8 +134,7 @@ Friend Class USerialPort
         _SerialPort.Close()
         End Sub
         Public Sub SendData(ByVal Data As String)
-            Dim RO_CommBudder_Readonly As Byte() = _Encoding.GetBytes(Data)
-            SendData(RO_CommBudder_Readonly)
+            SendData(_Encoding.GetBytes(Data))
         End Sub
         Public Sub SendData(ByVal bytes() As Byte)
             _SerialPort.Write(bytes, 0, bytes.Length)
