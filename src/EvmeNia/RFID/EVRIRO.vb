@@ -503,19 +503,19 @@ Public Class EVRIRO
                                 Dim TagID As String
                                 Dim DSFID As String
                                 Dim AFI As String
-                                Dim Byes As String
+                                Dim Bytes As String
                                 Dim Block As String
 
                                 ' Fields are cut at offsets 2, 4, 6 (16 characters), 22 and 24 and
                                 ' joined with ";" in that order, so a success payload needs at
                                 ' least 26 characters; a shorter one reports nothing.
                                 If SendDataTmp.Length < 26 Then Exit Select
-                                TagID = SendDataTmp.Substring(2, 2)
+                                AFI = SendDataTmp.Substring(2, 2)
                                 DSFID = SendDataTmp.Substring(4, 2)
-                                AFI = SendDataTmp.Substring(6, 16)
-                                Byes = SendDataTmp.Substring(22, 2)
+                                TagID = SendDataTmp.Substring(6, 16)
+                                Bytes = SendDataTmp.Substring(22, 2)
                                 Block = SendDataTmp.Substring(24, 2)
-                                SendEvent(ReadDataMsgEnum.IC_ReadTagInformation, TagID & ";" & DSFID & ";" & AFI & ";" & Byes & ";" & Block)
+                                SendEvent(ReadDataMsgEnum.IC_ReadTagInformation, AFI & ";" & DSFID & ";" & TagID & ";" & Bytes & ";" & Block)
                             Case "10"
                                 SendEvent(ReadDataMsgEnum.IC_ReadTagInformation, "Fail")
                         End Select
@@ -634,20 +634,20 @@ Public Class EVRIRO
                 End Select
             Case "R"
                 If SendDataTmp.Length >= 2 Then
-                    Dim Read_Id As String
+                    Dim Value As String
                     TagIDState = SendDataTmp.Substring(0, 2)
                     ' Parameters 01 to 03 are handled alike. The event carries only the text after
                     ' the parameter number, not the number itself.
                     Select Case TagIDState
                         Case "01"
-                            Read_Id = SendDataTmp.Substring(2)
-                            SendEvent(ReadDataMsgEnum.ReaderParameter, Read_Id)
+                            Value = SendDataTmp.Substring(2)
+                            SendEvent(ReadDataMsgEnum.ReaderParameter, Value)
                         Case "02"
-                            Read_Id = SendDataTmp.Substring(2)
-                            SendEvent(ReadDataMsgEnum.ReaderParameter, Read_Id)
+                            Value = SendDataTmp.Substring(2)
+                            SendEvent(ReadDataMsgEnum.ReaderParameter, Value)
                         Case "03"
-                            Read_Id = SendDataTmp.Substring(2)
-                            SendEvent(ReadDataMsgEnum.ReaderParameter, Read_Id)
+                            Value = SendDataTmp.Substring(2)
+                            SendEvent(ReadDataMsgEnum.ReaderParameter, Value)
                     End Select
                 End If
             Case "W"
@@ -655,13 +655,13 @@ Public Class EVRIRO
             Case "T"
                 SendEvent(ReadDataMsgEnum.NetworkID, SendDataTmp)
             Case "X"
-                Dim ID As String
-                Dim _Time As String
-                Dim data As String
-                Dim Signature As String
-                ' Log replies are told apart by length. Lengths 34, 42 and 50 share one layout: ID
-                ' (6), time (6), data (14), then the rest as signature, so the signature is 8, 16
-                ' or 24 characters. Length 12 is passed on with a "NoData" prefix. Other lengths
+                Dim LogNo As String
+                Dim LogNum As String
+                Dim LogDateTime As String
+                Dim TagID As String
+                ' Log replies are told apart by length. Lengths 34, 42 and 50 share one layout: log
+                ' number (6), count (6), date and time (14), then the rest as the tag ID, so the ID
+                ' is 8, 16 or 24 characters. Length 12 is passed on with a "NoData" prefix. Other lengths
                 ' raise no event.
                 Select Case SendDataTmp.Length
                     Case 6
@@ -669,23 +669,23 @@ Public Class EVRIRO
                     Case 12
                         SendEvent(ReadDataMsgEnum.GetLogData, "NoData" & SendDataTmp)
                     Case 34
-                        ID = SendDataTmp.Substring(0, 6)
-                        _Time = SendDataTmp.Substring(6, 6)
-                        data = SendDataTmp.Substring(12, 14)
-                        Signature = SendDataTmp.Substring(26)
-                        SendEvent(ReadDataMsgEnum.GetLogData, ID & ";" & _Time & ";" & data & ";" & Signature)
+                        LogNo = SendDataTmp.Substring(0, 6)
+                        LogNum = SendDataTmp.Substring(6, 6)
+                        LogDateTime = SendDataTmp.Substring(12, 14)
+                        TagID = SendDataTmp.Substring(26)
+                        SendEvent(ReadDataMsgEnum.GetLogData, LogNo & ";" & LogNum & ";" & LogDateTime & ";" & TagID)
                     Case 42
-                        ID = SendDataTmp.Substring(0, 6)
-                        _Time = SendDataTmp.Substring(6, 6)
-                        data = SendDataTmp.Substring(12, 14)
-                        Signature = SendDataTmp.Substring(26)
-                        SendEvent(ReadDataMsgEnum.GetLogData, ID & ";" & _Time & ";" & data & ";" & Signature)
+                        LogNo = SendDataTmp.Substring(0, 6)
+                        LogNum = SendDataTmp.Substring(6, 6)
+                        LogDateTime = SendDataTmp.Substring(12, 14)
+                        TagID = SendDataTmp.Substring(26)
+                        SendEvent(ReadDataMsgEnum.GetLogData, LogNo & ";" & LogNum & ";" & LogDateTime & ";" & TagID)
                     Case 50
-                        ID = SendDataTmp.Substring(0, 6)
-                        _Time = SendDataTmp.Substring(6, 6)
-                        data = SendDataTmp.Substring(12, 14)
-                        Signature = SendDataTmp.Substring(26)
-                        SendEvent(ReadDataMsgEnum.GetLogData, ID & ";" & _Time & ";" & data & ";" & Signature)
+                        LogNo = SendDataTmp.Substring(0, 6)
+                        LogNum = SendDataTmp.Substring(6, 6)
+                        LogDateTime = SendDataTmp.Substring(12, 14)
+                        TagID = SendDataTmp.Substring(26)
+                        SendEvent(ReadDataMsgEnum.GetLogData, LogNo & ";" & LogNum & ";" & LogDateTime & ";" & TagID)
 
                 End Select
             Case "Y"
