@@ -22,7 +22,7 @@ Module AKSModule_NET
                                          Optional ByVal fill As String = " ") As String
         Dim bFillByte As Byte()
         Dim bData As Byte()
-        Dim bGABPBYTECaiNumber As Byte()
+        Dim bResult As Byte()
         If StrData Is Nothing Then StrData = ""
         If StrData.Length = 0 And ByteLength = -1 Then Return ""
         ' A positive ByteLength truncates or pads to exactly that many bytes, so the result has 2
@@ -30,21 +30,21 @@ Module AKSModule_NET
         If ByteLength > 0 Then
             bFillByte = Encode.GetBytes(fill)
             bData = Encode.GetBytes(StrData)
-            ReDim bGABPBYTECaiNumber(ByteLength - 1)
-            For i = 0 To bGABPBYTECaiNumber.Length - 1
+            ReDim bResult(ByteLength - 1)
+            For i = 0 To bResult.Length - 1
                 If i > bData.Length - 1 Then
                     ' Only the first byte of the encoded fill is used, so fill must encode to at
                     ' least one byte whenever padding happens.
-                    bGABPBYTECaiNumber(i) = bFillByte(0)
+                    bResult(i) = bFillByte(0)
                 Else
-                    bGABPBYTECaiNumber(i) = bData(i)
+                    bResult(i) = bData(i)
                 End If
             Next
 
-            Return ArrayDecByteToHexCharString(bGABPBYTECaiNumber)
+            Return ArrayDecByteToHexCharString(bResult)
         Else
-            bGABPBYTECaiNumber = Encode.GetBytes(StrData)
-            Return ArrayDecByteToHexCharString(bGABPBYTECaiNumber)
+            bResult = Encode.GetBytes(StrData)
+            Return ArrayDecByteToHexCharString(bResult)
         End If
     End Function
     ''' <summary>

@@ -128,20 +128,20 @@ Friend Class StringToBlock
     Public Sub ProduceWriteData(WriteData() As Byte)
         ' Only the first byte of the encoded null char is used as padding, so extra bytes from
         ' multi-byte encodings are dropped.
-        Dim tmpChar_Readonly As Byte() = TextEncode_.GetBytes(vbNullChar)
+        Dim NullCharBytes As Byte() = TextEncode_.GetBytes(vbNullChar)
 
         ' This is a fixed 112-byte image, as in the string overloads, so shorter input is padded
         ' and longer input is cut. 112 bytes give 224 hex chars, which is 28 blocks of 4 bytes.
-        Dim RO_char_Buffer(111) As Byte
-        For i As Integer = 0 To RO_char_Buffer.Length - 1
+        Dim Image(111) As Byte
+        For i As Integer = 0 To Image.Length - 1
             If i > WriteData.Length - 1 Then
-                RO_char_Buffer(i) = tmpChar_Readonly(0)
+                Image(i) = NullCharBytes(0)
             Else
 
-                RO_char_Buffer(i) = WriteData(i)
+                Image(i) = WriteData(i)
             End If
         Next
-        Dim tmpdata As String = ArrayDecByteToHexCharString(RO_char_Buffer)
+        Dim tmpdata As String = ArrayDecByteToHexCharString(Image)
         Writeblock.block = Nothing
         ' Mid is 1-based, so i runs 1, 9, 17 and so on, and each 8-hex-char slice is one 4-byte
         ' block.
@@ -153,8 +153,8 @@ Friend Class StringToBlock
         SelectCardID_ = ""
     End Sub
     Public Sub ProduceWriteData(WriteData As String)
-        Const MaxDatainputlength_Readonly As Integer = 112
-        Dim tmpHexValue As String = ChrStringToEncodeHex(WriteData, TextEncode_, MaxDatainputlength_Readonly, vbNullChar)
+        Const MaxDataInputLength As Integer = 112
+        Dim tmpHexValue As String = ChrStringToEncodeHex(WriteData, TextEncode_, MaxDataInputLength, vbNullChar)
 
         Writeblock.block = Nothing
         For i As Integer = 1 To tmpHexValue.Length Step 8
@@ -179,8 +179,8 @@ Friend Class StringToBlock
     Private Sub ProduceWriteData()
         ' This uses Encoding.Default, not TextEncode.
         Dim encoding As System.Text.Encoding = System.Text.Encoding.Default
-        Const MaxDatainputlength_Readonly As Integer = 112
-        Dim tmpHexValue As String = ChrStringToEncodeHex(vbNullChar, encoding, MaxDatainputlength_Readonly, vbNullChar)
+        Const MaxDataInputLength As Integer = 112
+        Dim tmpHexValue As String = ChrStringToEncodeHex(vbNullChar, encoding, MaxDataInputLength, vbNullChar)
         Writeblock.block = Nothing
         For i As Integer = 1 To tmpHexValue.Length Step 8
             AddDataToWriteBuff(Mid(tmpHexValue, i, 8))
@@ -189,8 +189,8 @@ Friend Class StringToBlock
     End Sub
     Private Sub ProduceWriteData(c As Char)
         Dim encoding As System.Text.Encoding = System.Text.Encoding.Default
-        Const MaxDatainputlength_Readonly As Integer = 112
-        Dim tmpHexValue As String = ChrStringToEncodeHex(c, encoding, MaxDatainputlength_Readonly, c)
+        Const MaxDataInputLength As Integer = 112
+        Dim tmpHexValue As String = ChrStringToEncodeHex(c, encoding, MaxDataInputLength, c)
         Writeblock.block = Nothing
         For i As Integer = 1 To tmpHexValue.Length Step 8
             AddDataToWriteBuff(Mid(tmpHexValue, i, 8))
@@ -199,9 +199,9 @@ Friend Class StringToBlock
     End Sub
     Private Sub ProduceWriteData(b As Byte)
         Dim encoding As System.Text.Encoding = System.Text.Encoding.Default
-        Const MaxDatainputlength_Readonly As Integer = 112
+        Const MaxDataInputLength As Integer = 112
         ' Chr(b) is re-encoded with Encoding.Default and is also used as the padding char.
-        Dim tmpHexValue As String = ChrStringToEncodeHex(Chr(b), encoding, MaxDatainputlength_Readonly, Chr(b))
+        Dim tmpHexValue As String = ChrStringToEncodeHex(Chr(b), encoding, MaxDataInputLength, Chr(b))
         Writeblock.block = Nothing
         For i As Integer = 1 To tmpHexValue.Length Step 8
             AddDataToWriteBuff(Mid(tmpHexValue, i, 8))

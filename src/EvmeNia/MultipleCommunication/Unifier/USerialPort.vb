@@ -27,14 +27,14 @@ Friend Class USerialPort
             ' The text is stored first, even if a check below throws. Without exactly four comma
             ' fields, the port parameters keep their old values.
             If InStr(value, ",") > 0 Then
-                Dim RO_DataSPLT_Readonly() As String = Split(value, ",")
-                If RO_DataSPLT_Readonly.Length = 4 Then
+                Dim Fields() As String = Split(value, ",")
+                If Fields.Length = 4 Then
 
                     ' Char.IsNumber on a String checks only its first character, so "9x" passes
                     ' and Val yields 9.
-                    If Not Char.IsNumber(RO_DataSPLT_Readonly(0)) Then Throw New System.ApplicationException("BaudRate錯誤!")
+                    If Not Char.IsNumber(Fields(0)) Then Throw New System.ApplicationException("BaudRate錯誤!")
 
-                    Select Case RO_DataSPLT_Readonly(1).ToUpper
+                    Select Case Fields(1).ToUpper
                         ' Space parity is not accepted.
                         Case "O", "E", "M", "N"
 
@@ -42,12 +42,12 @@ Friend Class USerialPort
                             Throw New System.ApplicationException("Parity錯誤!")
                     End Select
 
-                    If Not Char.IsNumber(RO_DataSPLT_Readonly(2)) Then Throw New System.ApplicationException("DataBit錯誤!")
-                    If Not Char.IsNumber(RO_DataSPLT_Readonly(3)) Then Throw New System.ApplicationException("StopBit錯誤!")
+                    If Not Char.IsNumber(Fields(2)) Then Throw New System.ApplicationException("DataBit錯誤!")
+                    If Not Char.IsNumber(Fields(3)) Then Throw New System.ApplicationException("StopBit錯誤!")
 
 
-                    _BaudRate = Val(RO_DataSPLT_Readonly(0))
-                    Select Case RO_DataSPLT_Readonly(1).ToUpper
+                    _BaudRate = Val(Fields(0))
+                    Select Case Fields(1).ToUpper
                         Case "O"
                             _Parity = Parity.Odd
                         Case "E"
@@ -58,10 +58,10 @@ Friend Class USerialPort
                             _Parity = Parity.None
 
                     End Select
-                    _DataBits = CInt(RO_DataSPLT_Readonly(2))
+                    _DataBits = CInt(Fields(2))
                     ' The digit maps straight onto StopBits, where 1 is One, 2 is Two and 3 is
                     ' OnePointFive. 0 maps to None, which SerialPort rejects at Connect.
-                    _StopBits = CInt(RO_DataSPLT_Readonly(3))
+                    _StopBits = CInt(Fields(3))
 
                 End If
             End If
@@ -140,10 +140,10 @@ Friend Class USerialPort
             _SerialPort.Write(bytes, 0, bytes.Length)
         End Sub
         Public Sub GetData(ByRef Data As String)
-            Dim RO_CommBudder_Readonly() As Byte
-            GetData(RO_CommBudder_Readonly)
-            Dim Chars(_Decoder.GetCharCount(RO_CommBudder_Readonly, 0, RO_CommBudder_Readonly.Length) - 1) As Char
-            _Decoder.GetChars(RO_CommBudder_Readonly, 0, RO_CommBudder_Readonly.Length, Chars, 0)
+            Dim CommBuffer() As Byte
+            GetData(CommBuffer)
+            Dim Chars(_Decoder.GetCharCount(CommBuffer, 0, CommBuffer.Length) - 1) As Char
+            _Decoder.GetChars(CommBuffer, 0, CommBuffer.Length, Chars, 0)
             Data = Chars
         End Sub
         Public Sub GetData(ByRef bytes() As Byte)
