@@ -228,9 +228,9 @@ Public Class ReaderStandIn
                 Return "D00"
             Case "E"
                 If Type < 0 OrElse args.Length <> 4 OrElse Not IsHex(args) Then Return Fail
-                Dim Stored As Integer = Convert.ToInt32(args.Substring(2), 16)
-                If Stored > 15 Then Return Fail
-                LoginKey = StoredKeys(Type * 16 + Stored)
+                Dim Sector As Integer = Convert.ToInt32(args.Substring(2), 16)
+                If Sector > 15 Then Return Fail
+                LoginKey = StoredKeys(Type * 16 + Sector)
                 Return "E00"
             Case "F"
                 If args.Length <> 12 OrElse Not IsHex(args) Then Return Fail

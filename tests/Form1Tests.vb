@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ''' <summary>
-''' The main window's jobs, through Form1 itself: its Load connects to COM9, where a stand-in
+''' The main window's buttons, through Form1 itself: its Load connects to COM9, where a stand-in
 ''' reader serves, buttons are pressed with PerformClick and messages pumped until the list shows
 ''' the reply.
 ''' </summary>
@@ -161,9 +161,9 @@ Public Class Form1Tests
         Using W As New Window("icode")
             W.NextLine("Connect  ")
             Dim Reader As Object = GetType(Form1).GetField("_bt", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(W.Form)
-            Dim Fields As Type = GetType(EvmeNia.RFID.EVRIRO)
-            Dim Port As EvmeNia.MultipleCommunication.Unifier.USerialPort = Fields.GetField("__uSP", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Reader)
-            Dim PacketThread As Threading.Thread = Fields.GetField("_CheckPacke_Th", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Reader)
+            Dim ReaderType As Type = GetType(EvmeNia.RFID.EVRIRO)
+            Dim Port As EvmeNia.MultipleCommunication.Unifier.USerialPort = ReaderType.GetField("__uSP", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Reader)
+            Dim PacketThread As Threading.Thread = ReaderType.GetField("_CheckPacke_Th", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Reader)
             Dim Lines As New List(Of String)
             AddHandler W.Form.FormClosed, Sub() Lines.AddRange(W.Form.ListBox1.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
             W.Form.Close()
