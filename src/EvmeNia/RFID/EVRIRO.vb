@@ -661,8 +661,8 @@ Public Class EVRIRO
                 Dim TagID As String
                 ' Log replies are told apart by length. Lengths 34, 42 and 50 share one layout: log
                 ' number (6), count (6), date and time (14), then the rest as the tag ID, so the ID
-                ' is 8, 16 or 24 characters. Length 12 is passed on with a "NoData" prefix. Other lengths
-                ' raise no event.
+                ' is 8, 16 or 24 characters. Length 12 is passed on with a "NoData" prefix. Other
+                ' lengths raise no event.
                 Select Case SendDataTmp.Length
                     Case 6
                         SendEvent(ReadDataMsgEnum.GetLogNumber, SendDataTmp)
